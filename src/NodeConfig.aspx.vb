@@ -110,9 +110,30 @@ Partial Public Class NodeConfig
 
         Return result
     End Function
+    ''' <summary>
+    ''' Each listed NodeID that is not yet in NodeSettings gets a row; the columns not given take
+    ''' their defaults, with Precision -1 ("Auto"). Errors reach the caller's Catch.
+    ''' </summary>
     Private Sub AddNodes(ByVal NodeIDList As List(Of Integer))
+        Dim conStr As String = ConfigurationManager.ConnectionStrings("WGRDataConnectionString").ConnectionString
+        Dim NodeIDExistslist As List(Of Integer) = globalObject.GetNodeIDListFromDB()
 
+        Using cn As New SqlConnection(conStr)
+            cn.Open()
+            For Each NodeID As Integer In NodeIDList
+                If NodeIDExistslist.Contains(NodeID) Then
+                    Continue For
+                End If
+                Dim cmd As New SqlCommand("INSERT INTO [WGRData].[dbo].[NodeSettings]([NodeID],[Precision]) VALUES(@NodeID,-1)", cn)
+                cmd.Parameters.AddWithValue("@NodeID", NodeID)
+                cmd.ExecuteNonQuery()
+                NodeIDExistslist.Add(NodeID)
+                globalObject.Log("New NodeID " & NodeID & " added.", "NodeConfig_Trace", "")
+            Next
+        End Using
 
+        'update grid view
+        GridView1.DataBind()
     End Sub
     ''' <summary>
     ''' DeleteNodes catches its own errors and only sets ErrorDisplay_Label, so the grid is rebound

@@ -1,0 +1,167 @@
+Imports System.Diagnostics
+Imports System.IO
+Imports System.Net
+Imports System.Net.Http
+Imports System.Text.RegularExpressions
+Imports Microsoft.Data.Sqlite
+
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
+''' <summary>
+''' Starts the site with the README's start command once for all tests, and stops it at the end.
+''' </summary>
+Public Class Site
+    Implements IDisposable
+    Public Const Url As String = "http://127.0.0.1:8080/"
+    Public Shared ReadOnly Root As String = FindRoot()
+    Public Shared ReadOnly LogFolder As String = Path.Combine(Root, "run", "C:", "WGRLog")
+    Private ReadOnly Server As Process
+
+    Public Sub New()
+        Server = Process.Start(New ProcessStartInfo("bash", "start.sh") With {.WorkingDirectory = Root})
+        Dim deadline As DateTime = DateTime.Now.AddMinutes(3)
+        Using client As New HttpClient()
+            Do
+                Try
+                    If client.GetAsync(Url & "NodeDetail_WSTM.aspx").Result.IsSuccessStatusCode Then Exit Do
+                Catch ex As AggregateException
+                End Try
+                If DateTime.Now > deadline Then Throw New TimeoutException("The site did not answer.")
+                Threading.Thread.Sleep(500)
+            Loop
+        End Using
+    End Sub
+
+    Private Shared Function FindRoot() As String
+        Dim folder As String = AppContext.BaseDirectory
+        While Not File.Exists(Path.Combine(folder, "start.sh"))
+            folder = Path.GetDirectoryName(folder.TrimEnd(Path.DirectorySeparatorChar))
+        End While
+        Return folder
+    End Function
+
+    ''' <summary>
+    ''' Runs SQL on the database file of the SQL Server stand-in; values are @p0, @p1...
+    ''' </summary>
+    Public Shared Function Sql(ByVal text As String, ParamArray values As Object()) As Object
+        Using db As New SqliteConnection("Data Source=" & Path.Combine(Root, "run", "WGRData.db"))
+            db.Open()
+            Using cmd As New SqliteCommand(text, db)
+                For i As Integer = 0 To values.Length - 1
+                    cmd.Parameters.AddWithValue("@p" & i, values(i))
+                Next
+                Return cmd.ExecuteScalar()
+            End Using
+        End Using
+    End Function
+
+    Public Shared Function Now(ByVal secondsAgo As Integer) As String
+        Return DateTime.Now.AddSeconds(-secondsAgo).ToString("yyyy-MM-dd HH:mm:ss.fff")
+    End Function
+
+    Public Shared Function ReadLog(ByVal name As String) As String
+        Dim file As String = Path.Combine(LogFolder, name & ".txt")
+        Return If(IO.File.Exists(file), IO.File.ReadAllText(file), "")
+    End Function
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Server.Kill(True)
+        Server.WaitForExit()
+    End Sub
+End Class
+
+<CollectionDefinition("site")>
+Public Class SiteCollection
+    Implements ICollectionFixture(Of Site)
+End Class
+
+''' <summary>
+''' A browser without script: keeps cookies, and posts a page's form back as a browser would,
+''' with the fields given.
+''' </summary>
+Public Class Browser
+    Private ReadOnly Client As HttpClient
+    Public Html As String = ""
+    Public Response As HttpResponseMessage
+    Private PagePath As String = ""
+
+    Public Sub New()
+        Client = New HttpClient(New HttpClientHandler With {.CookieContainer = New CookieContainer()}) With {.BaseAddress = New Uri(Site.Url)}
+    End Sub
+
+    Public Function Open(ByVal path As String) As String
+        Return Receive(Client.GetAsync(path).Result)
+    End Function
+
+    ''' <summary>
+    ''' Posts the form with its current values, changed by fields: "name", "value" pairs, where a
+    ''' field whose name ends with a known control id is matched by that id.
+    ''' </summary>
+    Public Function Post(ByVal ParamArray fields As String()) As String
+        Return Receive(Client.PostAsync(PagePath, New FormUrlEncodedContent(Form(fields))).Result)
+    End Function
+
+    Public Function Upload(ByVal fileField As String, ByVal content As String, ByVal ParamArray fields As String()) As String
+        Dim body As New MultipartFormDataContent()
+        For Each field As KeyValuePair(Of String, String) In Form(fields)
+            body.Add(New StringContent(field.Value), field.Key)
+        Next
+        body.Add(New ByteArrayContent(Text.Encoding.UTF8.GetBytes(content)), FullName(fileField), "Nodeconfiguration.xls")
+        Return Receive(Client.PostAsync(PagePath, body).Result)
+    End Function
+
+    Private Function Receive(ByVal answer As HttpResponseMessage) As String
+        Response = answer
+        PagePath = answer.RequestMessage.RequestUri.PathAndQuery
+        Html = answer.Content.ReadAsStringAsync().Result
+        Return Html
+    End Function
+
+    Public Function FullName(ByVal id As String) As String
+        Dim match As Match = Regex.Match(Html, "name=""([^""]*\$)?" & Regex.Escape(id) & """")
+        Return If(match.Success, match.Groups(1).Value & id, id)
+    End Function
+
+    Private Function Form(ByVal fields As String()) As List(Of KeyValuePair(Of String, String))
+        Dim values As New List(Of KeyValuePair(Of String, String))
+        For Each tag As Match In Regex.Matches(Html, "<input [^>]*>")
+            Dim type As String = Attribute(tag.Value, "type")
+            If type = "submit" OrElse type = "file" OrElse ((type = "checkbox" OrElse type = "radio") AndAlso Not tag.Value.Contains("checked=")) Then Continue For
+            values.Add(New KeyValuePair(Of String, String)(Attribute(tag.Value, "name"), If(Attribute(tag.Value, "value"), "on")))
+        Next
+        For Each tag As Match In Regex.Matches(Html, "<select [^>]*>(.*?)</select>", RegexOptions.Singleline)
+            For Each selected As Match In Regex.Matches(tag.Groups(1).Value, "<option selected=""selected"" value=""([^""]*)""")
+                values.Add(New KeyValuePair(Of String, String)(Attribute(tag.Value, "name"), WebUtility.HtmlDecode(selected.Groups(1).Value)))
+            Next
+        Next
+        For i As Integer = 0 To fields.Length - 1 Step 2
+            Dim name As String = FullName(fields(i))
+            If Not fields(i).EndsWith("[]") Then values.RemoveAll(Function(v) v.Key = name)
+            values.Add(New KeyValuePair(Of String, String)(FullName(fields(i).TrimEnd("[]".ToCharArray())), fields(i + 1)))
+        Next
+        Return values
+    End Function
+
+    Private Shared Function Attribute(ByVal tag As String, ByVal name As String) As String
+        Dim match As Match = Regex.Match(tag, " " & name & "=""([^""]*)""")
+        Return If(match.Success, WebUtility.HtmlDecode(match.Groups(1).Value), Nothing)
+    End Function
+
+    ''' <summary>
+    ''' The text of the element with this id, tags removed.
+    ''' </summary>
+    Public Function TextOf(ByVal id As String) As String
+        Dim match As Match = Regex.Match(Html, "id=""[^""]*" & Regex.Escape(id) & """[^>]*>(.*?)</", RegexOptions.Singleline)
+        Return If(match.Success, WebUtility.HtmlDecode(match.Groups(1).Value).Trim(), Nothing)
+    End Function
+
+    ''' <summary>
+    ''' The grid row whose first cell holding text is this NodeID, as its HTML.
+    ''' </summary>
+    Public Function Row(ByVal nodeID As Integer) As String
+        For Each tr As Match In Regex.Matches(Html, "<tr[^>]*>(.*?)</tr>", RegexOptions.Singleline)
+            If Regex.IsMatch(tr.Value, "<td>" & nodeID & "</td>") Then Return tr.Value
+        Next
+        Return Nothing
+    End Function
+End Class
