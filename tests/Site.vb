@@ -55,6 +55,31 @@ Public Class Site
         End Using
     End Function
 
+    ''' <summary>
+    ''' Empties the tables and the site settings, so that each test starts from its own rows.
+    ''' </summary>
+    Public Shared Sub Clear()
+        For Each table As String In {"NodeSettings", "Readings", "Diagnostic", "Nodestatus", "WTRReadings", "WTRLastReadings",
+                                     "WTRUPSLastReadings", "WTRExcursionDetect", "WTR2ExcursionDetect", "WTRUPSExcursionDetect"}
+            Sql("DELETE FROM " & table)
+        Next
+        Sql("UPDATE SiteSettings SET Sitename='', Modem_PhoneNum=''")
+    End Sub
+
+    ''' <summary>
+    ''' Inserts a row given as column name, value pairs.
+    ''' </summary>
+    Public Shared Sub Insert(ByVal table As String, ParamArray columns As Object())
+        Dim names As New List(Of String)
+        Dim values As New List(Of Object)
+        For i As Integer = 0 To columns.Length - 1 Step 2
+            names.Add(CStr(columns(i)))
+            values.Add(If(columns(i + 1), DBNull.Value))
+        Next
+        Sql("INSERT INTO " & table & " (" & String.Join(",", names) & ") VALUES (" &
+            String.Join(",", Enumerable.Range(0, values.Count).Select(Function(i) "@p" & i)) & ")", values.ToArray())
+    End Sub
+
     Public Shared Function Now(ByVal secondsAgo As Integer) As String
         Return DateTime.Now.AddSeconds(-secondsAgo).ToString("yyyy-MM-dd HH:mm:ss.fff")
     End Function
