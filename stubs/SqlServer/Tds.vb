@@ -158,7 +158,8 @@ End Class
 
 ''' <summary>
 ''' Reads the fields of an RPC request: names and the parameter values of the types the client
-''' sends (int, bigint, decimal, float, bit, datetime, nvarchar, varchar, NULL).
+''' sends (int, bigint, decimal, float, bit, datetime, nvarchar, varchar, ntext, text,
+''' NULL).
 ''' </summary>
 Class TdsReader
     Private ReadOnly Data As Byte()
@@ -250,6 +251,12 @@ Class TdsReader
                     raw = Take(length)
                 End If
                 Return If(type = &HE7 OrElse type = &HEF, Encoding.Unicode.GetString(raw), Encoding.Latin1.GetString(raw))
+            Case &H63, &H23
+                Position += 4
+                Take(5)
+                Dim length As Integer = BitConverter.ToInt32(Take(4), 0)
+                If length = -1 Then Return DBNull.Value
+                Return If(type = &H63, Encoding.Unicode.GetString(Take(length)), Encoding.Latin1.GetString(Take(length)))
             Case &H1F
                 Return DBNull.Value
         End Select
