@@ -80,6 +80,27 @@ Public Class Site
             String.Join(",", Enumerable.Range(0, values.Count).Select(Function(i) "@p" & i)) & ")", values.ToArray())
     End Sub
 
+    ''' <summary>
+    ''' A unit of four channels, NodeID to NodeID+3, of precision 1 to 4, the fourth an open/close
+    ''' switch; its last readings are given as column, value pairs over these defaults.
+    ''' </summary>
+    Public Shared Sub Unit(ByVal deviceDetail As String, ByVal nodeID As Integer, ByVal timeStamp As String, ByVal ParamArray columns As Object())
+        For channel As Integer = 0 To 3
+            Insert("NodeSettings", "NodeID", nodeID + channel, "DeviceDetail", deviceDetail, "SampleRateSec", 60, "Precision", channel + 1,
+                   "NodeDetail", If(channel = 3, "BINARY-O/C", ""))
+        Next
+        Dim row As New Dictionary(Of String, Object) From {{"NodeID", nodeID}, {"Description", "Unit " & nodeID}, {"TimeStamp", timeStamp},
+            {"Reading1", 12.345}, {"Reading2", 1.25}, {"Reading3", 30.5}, {"Reading4", 1}, {"Reading5", -20.5}, {"BatteryStatus", 50}}
+        For flag As Integer = 1 To 5
+            row("Above_UCL" & flag) = "FALSE"
+            row("Below_LCL" & flag) = "FALSE"
+        Next
+        For i As Integer = 0 To columns.Length - 1 Step 2
+            row(CStr(columns(i))) = columns(i + 1)
+        Next
+        Insert("WTRLastReadings", row.SelectMany(Function(c) New Object() {c.Key, c.Value}).ToArray())
+    End Sub
+
     Public Shared Function Now(ByVal secondsAgo As Integer) As String
         Return DateTime.Now.AddSeconds(-secondsAgo).ToString("yyyy-MM-dd HH:mm:ss.fff")
     End Function
