@@ -1,4 +1,4 @@
-<%@ Page Language="C#" MasterPageFile="~/Masterpage.master" Inherits="Default_UPS" %>
+<%@ Page Language="C#" MasterPageFile="~/Masterpage.master" Inherits="Default_UPS" EnableEventValidation="false" %>
 <asp:Content ID="Content1" ContentPlaceHolderID="ContentPlaceHolder1" runat="server">
     <syncfusion:WaitingPopup ID="WaitingPopup2" runat="server" />
     <asp:Label ID="SortDirection_Label" runat="server" Visible="False" />

@@ -75,6 +75,7 @@ Public Class FreezerTests
         Assert.Equal("FileName.xls", Page.Response.Content.Headers.ContentDisposition.FileName)
         Assert.NotNull(Page.Row(100))
         Assert.NotNull(Page.Row(210))
+        Assert.DoesNotContain("<form", Page.Html)
     End Sub
 End Class
 
@@ -224,5 +225,6 @@ Public Class UpsTests
         Page.Post("Export_Button", "Export to Excel")
         Assert.Equal("FileName.xls", Page.Response.Content.Headers.ContentDisposition.FileName)
         Assert.Equal(11, NodeIDs().Split(","c).Length)
+        Assert.DoesNotContain("<form", Page.Html)
     End Sub
 End Class
