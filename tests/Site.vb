@@ -172,7 +172,7 @@ Public Class Browser
         Dim values As New List(Of KeyValuePair(Of String, String))
         For Each tag As Match In Regex.Matches(Html, "<input [^>]*>")
             Dim type As String = Attribute(tag.Value, "type")
-            If type = "submit" OrElse type = "file" OrElse ((type = "checkbox" OrElse type = "radio") AndAlso Not tag.Value.Contains("checked=")) Then Continue For
+            If {"submit", "button", "file"}.Contains(type) OrElse ((type = "checkbox" OrElse type = "radio") AndAlso Not tag.Value.Contains("checked=")) Then Continue For
             values.Add(New KeyValuePair(Of String, String)(Attribute(tag.Value, "name"), If(Attribute(tag.Value, "value"), "on")))
         Next
         For Each tag As Match In Regex.Matches(Html, "<select [^>]*>(.*?)</select>", RegexOptions.Singleline)
