@@ -5,6 +5,13 @@
 here=$(cd "$(dirname "$0")" && pwd)
 run=$here/run
 mkdir -p "$run/C:/WGRLog" "$run/nginx"
+# MONO_IOMAP turns single backslashes into slashes, but keeps the case and leaves doubled ones
+# (the "c:\\wgrlog\\..." paths of Admin and NodeConfig) in the file name: these spellings point at
+# the same files in C:/WGRLog.
+ln -sfn C: "$run/c:"
+ln -sfn WGRLog "$run/C:/wgrlog"
+ln -sfn C:/WGRLog/default.aspx "$run/"'c:\\wgrlog\\default.aspx'
+ln -sfn C:/WGRLog/Nodeconfiguration.xls "$run/"'c:\\WGRlog\\Nodeconfiguration.xls'
 [ -d "$run/registry" ] || cp -r "$here/settings" "$run/registry"
 export MONO_IOMAP=all MONO_REGISTRY_PATH=$run/registry
 cd "$run"

@@ -141,10 +141,15 @@ Public Class Browser
 
     ''' <summary>
     ''' Posts the form with its current values, changed by fields: "name", "value" pairs, where a
-    ''' field whose name ends with a known control id is matched by that id.
+    ''' field whose name ends with a known control id is matched by that id; Nothing drops it.
     ''' </summary>
     Public Function Post(ByVal ParamArray fields As String()) As String
         Return Receive(Client.PostAsync(PagePath, New FormUrlEncodedContent(Form(fields))).Result)
+    End Function
+
+    Public Function SignIn(ByVal user As String, ByVal password As String, ByVal page As String) As String
+        Open("login.aspx?ReturnUrl=%2f" & page)
+        Return Post("UserName", user, "Password", password, "Login_Button", "Sign in")
     End Function
 
     Public Function Upload(ByVal fileField As String, ByVal content As String, ByVal ParamArray fields As String()) As String
@@ -182,8 +187,8 @@ Public Class Browser
         Next
         For i As Integer = 0 To fields.Length - 1 Step 2
             Dim name As String = FullName(fields(i))
-            If Not fields(i).EndsWith("[]") Then values.RemoveAll(Function(v) v.Key = name)
-            values.Add(New KeyValuePair(Of String, String)(FullName(fields(i).TrimEnd("[]".ToCharArray())), fields(i + 1)))
+            values.RemoveAll(Function(v) v.Key = name)
+            If fields(i + 1) IsNot Nothing Then values.Add(New KeyValuePair(Of String, String)(name, fields(i + 1)))
         Next
         Return values
     End Function
