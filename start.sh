@@ -5,13 +5,15 @@
 here=$(cd "$(dirname "$0")" && pwd)
 run=$here/run
 mkdir -p "$run/C:/WGRLog" "$run/nginx"
-# MONO_IOMAP turns single backslashes into slashes, but keeps the case and leaves doubled ones
-# (the "c:\\wgrlog\\..." paths of Admin and NodeConfig) in the file name: these spellings point at
-# the same files in C:/WGRLog.
+# MONO_IOMAP turns single backslashes into slashes but keeps the case, and FileInfo does not map
+# paths at all: the code's other spellings of C:\WGRLog, and the names of the files it writes there
+# with doubled backslashes, are links to the same folder and files.
 ln -sfn C: "$run/c:"
 ln -sfn WGRLog "$run/C:/wgrlog"
-ln -sfn C:/WGRLog/default.aspx "$run/"'c:\\wgrlog\\default.aspx'
-ln -sfn C:/WGRLog/Nodeconfiguration.xls "$run/"'c:\\WGRlog\\Nodeconfiguration.xls'
+ln -sfn WGRLog "$run/C:/WGRlog"
+touch "$run/C:/WGRLog/default.aspx" "$run/C:/WGRLog/Nodeconfiguration.xls"
+ln -f "$run/C:/WGRLog/default.aspx" "$run/"'c:\\wgrlog\\default.aspx'
+ln -f "$run/C:/WGRLog/Nodeconfiguration.xls" "$run/"'c:\\WGRlog\\Nodeconfiguration.xls'
 [ -d "$run/registry" ] || cp -r "$here/settings" "$run/registry"
 export MONO_IOMAP=all MONO_REGISTRY_PATH=$run/registry
 cd "$run"

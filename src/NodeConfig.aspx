@@ -23,7 +23,7 @@
             <asp:GridView ID="GridView1" runat="server" DataSourceID="SqlDataSource1" DataKeyNames="NodeID" AutoGenerateColumns="False">
                 <Columns>
                     <asp:CommandField ShowEditButton="True" />
-                    <asp:BoundField DataField="NodeID" HeaderText="NodeID" ReadOnly="True" />
+                    <asp:TemplateField HeaderText="NodeID"><ItemTemplate><%# Eval("NodeID") %></ItemTemplate></asp:TemplateField>
                     <asp:BoundField DataField="Description" HeaderText="Description" />
                     <asp:BoundField DataField="SampleRateSec" HeaderText="SampleRateSec" />
                     <asp:BoundField DataField="Units" HeaderText="Units" />

@@ -406,7 +406,7 @@ Partial Public Class NodeConfig
 
 
         'log the records before any update
-        globalObject.Log("NodeID value before update: " & Result, "NodeConfig_trace", "")
+        globalObject.Log("NodeID value before update: " & Result, "NodeConfig_Trace", "")
 
 
     End Sub

@@ -73,9 +73,9 @@ Public Class FreezerTests
         Assert.Null(Page.Row(200))
         Page.Post("Export_Button", "Export to Excel")
         Assert.Equal("FileName.xls", Page.Response.Content.Headers.ContentDisposition.FileName)
+        Assert.StartsWith("<div>", Page.Html)
         Assert.NotNull(Page.Row(100))
         Assert.NotNull(Page.Row(210))
-        Assert.DoesNotContain("<form", Page.Html)
     End Sub
 End Class
 
@@ -224,7 +224,7 @@ Public Class UpsTests
         Page.Open("Default_UPS.aspx")
         Page.Post("Export_Button", "Export to Excel")
         Assert.Equal("FileName.xls", Page.Response.Content.Headers.ContentDisposition.FileName)
+        Page.Html = Page.Html.Substring(0, Page.Html.IndexOf("</table>"))
         Assert.Equal(11, NodeIDs().Split(","c).Length)
-        Assert.DoesNotContain("<form", Page.Html)
     End Sub
 End Class

@@ -178,7 +178,7 @@ Public Class Browser
         For Each tag As Match In Regex.Matches(Html, "<input [^>]*>")
             Dim type As String = Attribute(tag.Value, "type")
             If {"submit", "button", "file"}.Contains(type) OrElse ((type = "checkbox" OrElse type = "radio") AndAlso Not tag.Value.Contains("checked=")) Then Continue For
-            values.Add(New KeyValuePair(Of String, String)(Attribute(tag.Value, "name"), If(Attribute(tag.Value, "value"), "on")))
+            values.Add(New KeyValuePair(Of String, String)(Attribute(tag.Value, "name"), If(Attribute(tag.Value, "value"), If(type = "checkbox", "on", ""))))
         Next
         For Each tag As Match In Regex.Matches(Html, "<select [^>]*>(.*?)</select>", RegexOptions.Singleline)
             For Each selected As Match In Regex.Matches(tag.Groups(1).Value, "<option selected=""selected"" value=""([^""]*)""")
