@@ -20,7 +20,7 @@ Public Class NodeConfigTests
 
     <Fact>
     Public Sub OnlyAdminAndMasterReachThePage()
-        Page.Open("NodeConfig.aspx")
+        Page.Open("Nodeconfig.aspx")
         Assert.EndsWith("/login.aspx?ReturnUrl=%2fNodeconfig.aspx", Page.Response.RequestMessage.RequestUri.ToString())
         SignIn()
         Assert.EndsWith("/Nodeconfig.aspx", Page.Response.RequestMessage.RequestUri.ToString())
