@@ -98,13 +98,15 @@ Public Class admin
             Dim proxyRegKey As Microsoft.Win32.RegistryKey
             proxyRegKey = Registry.LocalMachine.OpenSubKey("Software\Cypress", False)
             Dim ProxyString As String = ""
-            ' A missing value comes back as Nothing, which compares equal to "" here, so the
-            ' textbox is left empty.
-            If proxyRegKey.GetValue("ProxyString") <> "" Then
-                ProxyString = proxyRegKey.GetValue("ProxyString")
+            If proxyRegKey IsNot Nothing Then
+                ' A missing value comes back as Nothing, which compares equal to "" here, so the
+                ' textbox is left empty.
+                If proxyRegKey.GetValue("ProxyString") <> "" Then
+                    ProxyString = proxyRegKey.GetValue("ProxyString")
+                End If
+                ProxyServer_TextBox.Text = ProxyString
+                proxyRegKey.Close()
             End If
-            ProxyServer_TextBox.Text = ProxyString
-            proxyRegKey.Close()
 
         End If
     End Sub
@@ -144,13 +146,16 @@ Public Class admin
             db.Close()
         Catch ex As Exception
             If Not db Is Nothing Then db.Close()
-            ' Failures go only to the event log. The page shows no message for a failed delete.
             globalObject.WriteToEventLog(ex.Message, EventLogEntryType.Error)
+            ErrorDisplay_Label.Text = "Please Verify the input and try again."
         End Try
     End Sub
 
     Protected Sub Button7_Click(ByVal sender As Object, ByVal e As EventArgs) Handles Button7.Click
         Dim MyLogLine As String
+        If ListBox1.SelectedItem Is Nothing Then
+            Exit Sub
+        End If
         MyLogLine = ListBox1.SelectedItem.Text
 
         'define a new StreamReader object using the MyLogLine

@@ -21,7 +21,7 @@ Partial Class Default_Freezer
     Private EnableVerify As Boolean = False
     ''' <summary>
     ''' Maps a node ID to 1 (one distinct Reading5 value) or 2 (two or more). It is filled by
-    ''' GetDuplicateData, which runs only on the first, non-postback request.
+    ''' GetDuplicateData on every request, so that a grid rebound on a postback is coloured too.
     ''' </summary>
     Private ServerNodeDetails As New SortedDictionary(Of Integer, Integer)
     Private NodeList() As CGlobal.NodeInfo
@@ -63,31 +63,30 @@ Partial Class Default_Freezer
 
             Dim path As String = "Software\Cypress"
 
-            ' If this key is absent, key is Nothing, the exception is caught below, and the alarm
-            ' indicator is not updated on that request.
+            ' If this key is absent, key is Nothing and the defaults stay in place.
             key = Registry.LocalMachine.OpenSubKey(path, False)
 
             NodeList = globalObject.GetNodeInfoListFromDB()
 
-            ' A missing registry value compares equal to "", so the default stays in place.
-            If key.GetValue("NodeSampleIntervalCount") <> "" Then
-                NodeSampleIntervalCount = key.GetValue("NodeSampleIntervalCount")
+            If key IsNot Nothing Then
+                ' A missing registry value compares equal to "", so the default stays in place.
+                If key.GetValue("NodeSampleIntervalCount") <> "" Then
+                    NodeSampleIntervalCount = key.GetValue("NodeSampleIntervalCount")
+                End If
+
+
+                'Read config values 
+                If key.GetValue("Low_Batt_Voltage_Trip_Limit") <> "" Then
+                    BatteryVoltageTripLimit = key.GetValue("Low_Batt_Voltage_Trip_Limit")
+                End If
+
+                key.Close()
             End If
 
-
-            'Read config values 
-            If key.GetValue("Low_Batt_Voltage_Trip_Limit") <> "" Then
-                BatteryVoltageTripLimit = key.GetValue("Low_Batt_Voltage_Trip_Limit")
-            End If
-
-            key.Close()
-
-            ' Duplicate data is gathered only on the first request. Postbacks reuse the grid
-            ' state.
-            If Not Page.IsPostBack Then
-                NodeList = globalObject.GetNodeInfoListFromDB()
-                GetDuplicateData()
-            End If
+            ' Duplicate data is gathered on every request, since a postback such as the export
+            ' rebinds the grid.
+            NodeList = globalObject.GetNodeInfoListFromDB()
+            GetDuplicateData()
 
             ' The alarm indicator is refreshed on every request, postbacks included.
             UpdateAlarmStatus()
@@ -174,6 +173,7 @@ Partial Class Default_Freezer
                         ElseIf nodeDetail = "BINARY-C/O" Then
                             If Not fExcursion Then
                                 alarmDisplayStatus = True
+                                Exit While
                             End If
                         End If
                     End While
@@ -550,8 +550,8 @@ Partial Class Default_Freezer
     End Function
 
     Private Function GetDuplicateData() As Boolean
-        Dim FromDate As String = CStr(Now.AddDays(-2))
-        Dim ToDate As String = CStr(Now)
+        Dim FromDate As Date = Now.AddDays(-2)
+        Dim ToDate As Date = Now
         Dim currentNode As CGlobal.NodeInfo
         Dim sqlCmd As SqlCommand
         Dim connection As SqlConnection
@@ -615,6 +615,7 @@ Partial Class Default_Freezer
             connection.Close()
 
         Catch ex As Exception
+            If connection IsNot Nothing Then connection.Close()
             globalObject.Log("GetDuplicateData() Error;" & ex.Message, "WGRWebApp", "Default.aspx.vb")
         End Try
     End Function
@@ -647,6 +648,7 @@ Partial Class Default_Freezer
             Response.End()
 
             globalObject.Log("exit Export_Button_Click()", "WGRWebApp", ModuleName)
+        Catch ex As System.Threading.ThreadAbortException
         Catch ex As Exception
             globalObject.WriteToEventLog(ex.Message, EventLogEntryType.Error)
             globalObject.Log(ex.Message, "WGRWebApp", ModuleName)

@@ -49,21 +49,21 @@ Partial Public Class Default_ST
             Dim RegKey As Microsoft.Win32.RegistryKey
             RegKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("Software\Cypress", False)
             NodeList = globalObject.GetNodeInfoListFromDB()
-            ' The default of 4 is kept when the value is absent or empty. Any failure in this
-            ' block, including a missing registry key, is logged and also skips UpdateAlarmStatus.
-            If (RegKey.GetValue("NodeSampleIntervalCount") <> "") Then
-                NodeSampleIntervalCount = CInt(RegKey.GetValue("NodeSampleIntervalCount"))
+            If RegKey IsNot Nothing Then
+                ' The default of 4 is kept when the key or the value is absent or empty. Any failure
+                ' in this block is logged and also skips UpdateAlarmStatus.
+                If (RegKey.GetValue("NodeSampleIntervalCount") <> "") Then
+                    NodeSampleIntervalCount = CInt(RegKey.GetValue("NodeSampleIntervalCount"))
+                End If
+                If (RegKey.GetValue("Low_Batt_Voltage_Trip_Limit") <> "") Then
+                    BatteryVoltageTripLimit = RegKey.GetValue("Low_Batt_Voltage_Trip_Limit")
+                End If
+                RegKey.Close()
             End If
-            If (RegKey.GetValue("Low_Batt_Voltage_Trip_Limit") <> "") Then
-                BatteryVoltageTripLimit = RegKey.GetValue("Low_Batt_Voltage_Trip_Limit")
-            End If
-            RegKey.Close()
-            ' ServerNodeDetails is filled only on the first load and is not kept across requests.
-            ' On postbacks it stays empty, so IsDuplicate returns False for every node.
-            If Not Page.IsPostBack Then
-                NodeList = globalObject.GetNodeInfoListFromDB() 'load able NodeID list from the DB
-                GetDuplicateData()
-            End If
+            ' ServerNodeDetails is not kept across requests, so it is filled on every request,
+            ' postbacks such as the export included.
+            NodeList = globalObject.GetNodeInfoListFromDB() 'load able NodeID list from the DB
+            GetDuplicateData()
             UpdateAlarmStatus()
         Catch ex As Exception
             globalObject.Log("Page_Load() Error;" + ex.Message, "WGRWebApp", ModuleName)
@@ -391,8 +391,8 @@ Partial Public Class Default_ST
 
     Private Function GetDuplicateData() As Boolean
         ' The query uses endTime as the lower bound and startTime as the upper bound of BETWEEN.
-        Dim endTime As String = Now.AddDays(-2)
-        Dim startTime As String = Now
+        Dim endTime As Date = Now.AddDays(-2)
+        Dim startTime As Date = Now
         Dim ConStr As String
         Dim MyDataReader As SqlDataReader
         Dim cmd As SqlCommand
@@ -446,6 +446,7 @@ Partial Public Class Default_ST
             con.Close()
 
         Catch ex As Exception
+            If con IsNot Nothing Then con.Close()
             globalObject.Log("GetDuplicateData() Error;" + ex.Message, "WGRWebApp", ModuleName)
         End Try
     End Function
@@ -468,10 +469,11 @@ Partial Public Class Default_ST
             Dim htmlWrite As HtmlTextWriter = New HtmlTextWriter(stringWrite)
             GridView1.RenderControl(htmlWrite)
             Response.Write(stringWrite.ToString())
-            ' Response.End raises a ThreadAbortException. The Catch below logs it, and the abort
-            ' is raised again when the Catch ends, so the log calls after it do not run.
+            ' Response.End raises a ThreadAbortException. Its Catch below does not log it, and the
+            ' abort is raised again when the Catch ends, so the log calls after it do not run.
             Response.End()
             globalObject.Log("exit Export_Button_Click()", "WGRWebApp", ModuleName)
+        Catch ex As System.Threading.ThreadAbortException
         Catch ex As Exception
             globalObject.WriteToEventLog(ex.Message, EventLogEntryType.Error)
             globalObject.Log(ex.Message, "WGRWebApp", ModuleName)

@@ -35,11 +35,13 @@ Partial Class Default_UPS
         Dim key As RegistryKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("Software\Cypress", False)
 
         NodeList = globalObject.GetNodeInfoListFromDB
-        If key.GetValue("NodeSampleIntervalCount") <> "" Then
-            NodeSampleIntervalCount = CInt(key.GetValue("NodeSampleIntervalCount"))
-        End If
+        If key IsNot Nothing Then
+            If key.GetValue("NodeSampleIntervalCount") <> "" Then
+                NodeSampleIntervalCount = CInt(key.GetValue("NodeSampleIntervalCount"))
+            End If
 
-        key.Close()
+            key.Close()
+        End If
         If IsPostBack = False Then
             Update("", "")
         End If
@@ -130,7 +132,9 @@ Partial Class Default_UPS
         If Not Array.Exists(AllowedSortFields, Function(field) String.Equals(field, Sortfield1, StringComparison.OrdinalIgnoreCase)) Then
             Sortfield1 = "NodeID"
         End If
-        If SortDirection_Label.Text = "ASC" Then
+        If Sorttype1 = "ASC" Or Sorttype1 = "DESC" Then
+            ' Paging and the export pass the order kept in the session; it is not toggled.
+        ElseIf SortDirection_Label.Text = "ASC" Then
             Sorttype1 = "DESC"
         ElseIf SortDirection_Label.Text = "DESC" Then
             Sorttype1 = "ASC"
@@ -138,6 +142,8 @@ Partial Class Default_UPS
             Sorttype1 = "ASC"
         End If
         SortDirection_Label.Text = Sorttype1
+        Session("SortField") = Sortfield1
+        Session("SortType") = Sorttype1
         Dim server As String = ""
         Try
             BankList = GetSelectedBatteryList()
@@ -205,6 +211,9 @@ Partial Class Default_UPS
         Dim node As Integer
         Dim IsNodeInactive As Boolean = False
         If e.Row.RowType = DataControlRowType.DataRow Then
+            If e.Row.DataItem Is Nothing Then
+                Exit Sub
+            End If
             node = DataBinder.Eval(e.Row.DataItem, "NodeID")
             If node = 0 Then
                 Exit Sub
@@ -377,6 +386,7 @@ Partial Class Default_UPS
 
             globalObject.Log("exit Export_Button_Click()", "WGRWebApp", ModuleName)
 
+        Catch Ex As System.Threading.ThreadAbortException
         Catch Ex As Exception
             globalObject.WriteToEventLog(Ex.Message, EventLogEntryType.Error)
             globalObject.Log(Ex.Message, "WGRWebApp", ModuleName)

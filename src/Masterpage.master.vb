@@ -29,9 +29,12 @@ Partial Public Class MasterPage
                 strLanguage = Request.UserLanguages(0) 'Returns the language of the client
             End If
             If strLanguage <> "" Then
-                ' CreateSpecificCulture throws on a tag it cannot resolve. Because this runs
-                ' first, that jumps to the Catch and skips the site name and the menu as well.
-                Thread.CurrentThread.CurrentCulture = CultureInfo.CreateSpecificCulture(strLanguage)
+                ' CreateSpecificCulture throws on a tag it cannot resolve; the culture is then
+                ' left as it is, and the site name and the menu are still set.
+                Try
+                    Thread.CurrentThread.CurrentCulture = CultureInfo.CreateSpecificCulture(strLanguage)
+                Catch ex As ArgumentException
+                End Try
             End If
 
             Using Con As New SqlConnection(constr)
@@ -44,10 +47,9 @@ Partial Public Class MasterPage
                     ' A NULL site name becomes "", which leaves Label1 showing its markup text.
                     Sitename = IIf(myReader(0) Is DBNull.Value, "", myReader(0))
                     ' The second selected column holds the semicolon-separated device-type list.
-                    ' With several rows the last row wins; with none, DeviceType stays empty. A
-                    ' NULL here cannot convert to String, so it throws and the menu is never
-                    ' built.
-                    DeviceType = myReader(1)
+                    ' With several rows the last row wins; with none, or a NULL, DeviceType stays
+                    ' empty.
+                    DeviceType = IIf(myReader(1) Is DBNull.Value, "", myReader(1))
                 End While
 
                 If Sitename <> "" Then
@@ -169,10 +171,9 @@ Partial Public Class MasterPage
                     End If
 
                     ' In submenu mode the top item opens the same page as its first child. That is
-                    ' the first type matched, in the order of the checks above. Index 0 must
-                    ' exist, so at least one check has to match; otherwise the exception reaches
-                    ' the Catch in Page_Load.
-                    If UBound(s) > 1 Then
+                    ' the first type matched, in the order of the checks above. With no match the
+                    ' top item keeps its link.
+                    If UBound(s) > 1 And Menu1.Items(i).Items.Count > 0 Then
 
                         Menu1.Items(i).SetNavigateUrl(CType(Menu1.Items(i).Items(0), MenuControl.PanelItemBase).NavigateUrl)
                     End If
@@ -208,7 +209,7 @@ Partial Public Class MasterPage
                         End If
                     End If
 
-                    If UBound(s) > 1 Then
+                    If UBound(s) > 1 And Menu1.Items(i).Items.Count > 0 Then
 
                         Menu1.Items(i).SetNavigateUrl(CType(Menu1.Items(i).Items(0), MenuControl.PanelItemBase).NavigateUrl)
                     End If
@@ -279,7 +280,7 @@ Partial Public Class MasterPage
                         End If
                     End If
 
-                    If UBound(s) > 1 Then
+                    If UBound(s) > 1 And Menu1.Items(i).Items.Count > 0 Then
 
                         Menu1.Items(i).SetNavigateUrl(CType(Menu1.Items(i).Items(0), MenuControl.PanelItemBase).NavigateUrl)
                     End If
@@ -349,7 +350,7 @@ Partial Public Class MasterPage
                         End If
                     End If
 
-                    If UBound(s) > 1 Then
+                    If UBound(s) > 1 And Menu1.Items(i).Items.Count > 0 Then
                         Menu1.Items(i).SetNavigateUrl(CType(Menu1.Items(i).Items(0), MenuControl.PanelItemBase).NavigateUrl)
                     End If
 
@@ -412,7 +413,7 @@ Partial Public Class MasterPage
                         End If
                     End If
 
-                    If UBound(s) > 1 Then
+                    If UBound(s) > 1 And Menu1.Items(i).Items.Count > 0 Then
                         Menu1.Items(i).SetNavigateUrl(CType(Menu1.Items(i).Items(0), MenuControl.PanelItemBase).NavigateUrl)
 
                     End If

@@ -257,16 +257,18 @@ Partial Public Class NodeConfig
 
             'Get the keys
             Dim SubKey As RegistryKey
-            ' OpenSubKey returns Nothing when the key is absent. The next line then throws, and
-            ' the Catch skips the rest of Page_Load, including the AddButton script.
-            SubKey = Registry.LocalMachine.OpenSubKey("Software\Cypress", False)
-            ' A missing Version value compares equal to "" here, so the label keeps its markup
+            ' OpenSubKey returns Nothing when the key is absent; the label then keeps its markup
             ' text.
-            If SubKey.GetValue("Version") <> "" Then
-                Version_Label.Text = "Version - " & SubKey.GetValue("Version")
-            End If
+            SubKey = Registry.LocalMachine.OpenSubKey("Software\Cypress", False)
+            If SubKey IsNot Nothing Then
+                ' A missing Version value compares equal to "" here, so the label keeps its markup
+                ' text.
+                If SubKey.GetValue("Version") <> "" Then
+                    Version_Label.Text = "Version - " & SubKey.GetValue("Version")
+                End If
 
-            SubKey.Close()
+                SubKey.Close()
+            End If
             'set error message text to nothing
             Me.ErrorDisplay_Label.Text = ""
 
@@ -295,7 +297,9 @@ Partial Public Class NodeConfig
 
 
         If (e.Row.RowType = DataControlRowType.DataRow) Then
-
+            If e.Row.DataItem Is Nothing Then
+                Exit Sub
+            End If
 
             ' A NULL Precision keeps -1 and shows as "Auto"; a stored -1 shows the same way.
             If DataBinder.Eval(e.Row.DataItem, "Precision") IsNot DBNull.Value Then
@@ -630,9 +634,11 @@ Partial Public Class NodeConfig
                     DeviceType = arr(16)
                     DeviceDetail = arr(17)
                     IPAddress = arr(18)
-                    ' The exported APMACAddress column (index 19) is never read; every imported
-                    ' row stores 0.
-                    APMacAddress = 0
+                    ' A row without an APMACAddress ends at IPAddress (index 18) once trimmed, and
+                    ' stores 0.
+                    If arr.Length > 19 Then
+                        APMacAddress = arr(19)
+                    End If
                 End If
 
                 ' An empty Precision field is stored as -1, which GridView1_RowCreated shows as
@@ -678,9 +684,9 @@ Partial Public Class NodeConfig
                     cmd.Parameters.AddWithValue("@MaxValue", arr(5))
                     cmd.Parameters.AddWithValue("@LCL", arr(6))
                     cmd.Parameters.AddWithValue("@UCL", arr(7))
-                    ' Only the exact text "FALSE" maps to 0. Any other text, including "False",
-                    ' "false" or an empty field, maps to 1.
-                    cmd.Parameters.AddWithValue("@SMSAlarm", IIf(arr(8) = "FALSE", "0", "1"))
+                    ' "FALSE" in any case, as the export writes "False", maps to 0. Any other text,
+                    ' including an empty field, maps to 1.
+                    cmd.Parameters.AddWithValue("@SMSAlarm", IIf(UCase(arr(8)) = "FALSE", "0", "1"))
                     cmd.Parameters.AddWithValue("@Excursion_Limit", arr(11))
                     cmd.Parameters.AddWithValue("@DeviceID", arr(12))
                     cmd.Parameters.AddWithValue("@Precision", precisionvalue)
@@ -714,9 +720,9 @@ Partial Public Class NodeConfig
                     cmd.Parameters.AddWithValue("@MaxValue", arr(5))
                     cmd.Parameters.AddWithValue("@LCL", arr(6))
                     cmd.Parameters.AddWithValue("@UCL", arr(7))
-                    cmd.Parameters.AddWithValue("@SMSAlarm", IIf(arr(8) = "FALSE", "0", "1"))
-                    cmd.Parameters.AddWithValue("@LCL_Tripped", IIf(arr(9) = "FALSE", "0", "1"))
-                    cmd.Parameters.AddWithValue("@UCL_Tripped", IIf(arr(10) = "FALSE", "0", "1"))
+                    cmd.Parameters.AddWithValue("@SMSAlarm", IIf(UCase(arr(8)) = "FALSE", "0", "1"))
+                    cmd.Parameters.AddWithValue("@LCL_Tripped", IIf(UCase(arr(9)) = "FALSE", "0", "1"))
+                    cmd.Parameters.AddWithValue("@UCL_Tripped", IIf(UCase(arr(10)) = "FALSE", "0", "1"))
                     cmd.Parameters.AddWithValue("@Excursion_Limit", arr(11))
                     cmd.Parameters.AddWithValue("@DeviceID", arr(12))
                     cmd.Parameters.AddWithValue("@Precision", precisionvalue)
@@ -773,10 +779,13 @@ Partial Public Class NodeConfig
                     ' The upload overwrites the same server file that the export writes and the
                     ' import reads, so all three code paths must use the same path.
                     FileUpload1.PostedFile.SaveAs(filename)
-
+                Else
+                    Return False
                 End If
 
             Catch ex As Exception
+                globalObject.Log(ex.Message, "WGRWebApp", MainModule)
+                Me.ErrorDisplay_Label.Text = globalObject.Error_Message
                 Return False
 
             End Try
@@ -849,6 +858,7 @@ Partial Public Class NodeConfig
             SendFile(fileName1, outputFilename)
 
 
+        Catch ex As Threading.ThreadAbortException
         Catch ex As Exception
 
             cn.Close()
@@ -871,10 +881,9 @@ Partial Public Class NodeConfig
                 'Add new header information
                 With Response
 
-                    ' Response.End raises ThreadAbortException. The Catch below logs it and sets
-                    ' the label, and the runtime rethrows it at the end of each Catch, so the
-                    ' download still completes. The Catch in FileExport_Button_Click logs it
-                    ' again.
+                    ' Response.End raises ThreadAbortException. The Catches below and in
+                    ' FileExport_Button_Click for it do nothing, and the runtime rethrows it at
+                    ' the end of each, so the download still completes.
                     .ContentType = "application/octet-stream"
                     .AddHeader("Content-Disposition", "attachment; filename=" + strSuggestedName)
                     .AddHeader("Content-Length", file.Length.ToString())
@@ -887,6 +896,7 @@ Partial Public Class NodeConfig
                 ' Not Found
                 globalObject.Log("Error while saving the file.", "WGRWebApp", MainModule)
             End If
+        Catch ex As Threading.ThreadAbortException
         Catch ex As Exception
 
             globalObject.Log(ex.Message, "WGRWebApp", MainModule)

@@ -26,6 +26,8 @@ Public Class AdminTests
         File.WriteAllText(Path.Combine(Site.LogFolder, "Viewer_Trace.txt"), "first line" & vbCrLf)
         Page.SignIn("master", "master", "Admin.aspx")
         Assert.Contains("<option value=""C:\WGRLog\Viewer_Trace.txt"">C:\WGRLog\Viewer_Trace.txt</option>", Page.Html)
+        Page.Post("Button7", "Show")
+        Assert.Equal(Net.HttpStatusCode.OK, Page.Response.StatusCode)
         Page.Post("ListBox1", "C:\WGRLog\Viewer_Trace.txt", "Button7", "Show")
         Assert.Equal("first line", Page.TextOf("TextBox1"))
     End Sub

@@ -103,6 +103,20 @@ Public Class NodeConfigTests
     End Sub
 
     <Fact>
+    Public Sub ExportedFileImportsBackUnchanged()
+        Site.Sql("UPDATE NodeSettings SET NodeDetail='T', NodeConfigDetail='C', DeviceType='Freezer', DeviceDetail='WFM', IPAddress='10.0.0.5', APMACAddress='12345'")
+        SignIn()
+        Page.Post("FileExport_Button", "Export")
+        Dim file As String = Page.Html
+        Site.Sql("DELETE FROM NodeSettings WHERE NodeID=6")
+        Page.Open("Nodeconfig.aspx")
+        Page.Upload("FileUpload1", file, "FileImport_Button", "Import")
+        For Each nodeID As Integer In {5, 6}
+            Assert.Equal("0;0;0;12345", CStr(Site.Sql("SELECT SMSAlarm || ';' || LCL_Tripped || ';' || UCL_Tripped || ';' || APMACAddress FROM NodeSettings WHERE NodeID=@p0", nodeID)))
+        Next
+    End Sub
+
+    <Fact>
     Public Sub ImportWithoutAFileDoesNothing()
         SignIn()
         Page.Post("FileImport_Button", "Import")

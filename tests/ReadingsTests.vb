@@ -49,6 +49,8 @@ Public Class FreezerTests
         Page.Open("Default_Freezer.aspx")
         Assert.Matches("(?s)background-color:LightYellow.*-20.500    -Verify", Page.Row(100))
         Assert.DoesNotContain("background-color", Page.Row(110))
+        Page.Post("Export_Button", "Export to Excel")
+        Assert.Matches("(?s)background-color:LightYellow.*-20.500    -Verify", Page.Row(100))
     End Sub
 
     <Fact>
@@ -60,6 +62,12 @@ Public Class FreezerTests
 
         Site.Sql("UPDATE WTRExcursionDetect SET Excursion='FALSE'")
         Site.Sql("UPDATE WTRLastReadings SET Above_UCL4='TRUE'")
+        Page.Open("Default_Freezer.aspx")
+        Assert.Contains("style=""background-color:Red;""", Page.Html)
+
+        Site.Sql("UPDATE WTRLastReadings SET Above_UCL4='FALSE'")
+        Site.Unit("WFM", 90, Site.Now(10))
+        Site.Sql("UPDATE NodeSettings SET NodeDetail='BINARY-C/O' WHERE NodeID=93")
         Page.Open("Default_Freezer.aspx")
         Assert.Contains("style=""background-color:Red;""", Page.Html)
     End Sub
@@ -131,10 +139,14 @@ Public Class SteamTrapTests
     <Fact>
     Public Sub ExportSendsTheGridAsAnExcelFile()
         Site.Unit("WSTM", 100, Site.Now(10))
+        Site.Unit("WSTM", 110, Site.Now(10))
+        Site.Sql("UPDATE NodeSettings SET NodeConfigDetail='EnableVerify=True' WHERE NodeID=112")
+        Site.Insert("WTRReadings", "NodeID", 110, "TimeStamp", Site.Now(3600), "Reading5", 21.5)
         Page.Open("Default_ST.aspx")
         Page.Post("Export_Button", "Export to Excel")
         Assert.Equal("FileName.xls", Page.Response.Content.Headers.ContentDisposition.FileName)
         Assert.Contains(">30.5    -OK<", Page.Row(100))
+        Assert.Contains(">30.5    -Verify<", Page.Row(110))
     End Sub
 End Class
 
@@ -173,14 +185,17 @@ Public Class UpsTests
     End Sub
 
     <Fact>
-    Public Sub SortingByAColumnTogglesTheDirection()
-        Battery(301, "UPS1_Bank1_2")
-        Battery(302, "UPS1_Bank1_1")
+    Public Sub SortingByAColumnTogglesTheDirectionAndPagingKeepsTheOrder()
+        For nodeID As Integer = 301 To 311
+            Battery(nodeID, "UPS1_Bank1_" & (nodeID - 300).ToString("00"))
+        Next
         Page.Open("Default_UPS.aspx")
         Page.Post("__EVENTTARGET", "ctl00$ContentPlaceHolder1$GridView1", "__EVENTARGUMENT", "Sort$Description")
-        Assert.Equal("301,302", NodeIDs())
+        Assert.StartsWith("311,310,", NodeIDs())
         Page.Post("__EVENTTARGET", "ctl00$ContentPlaceHolder1$GridView1", "__EVENTARGUMENT", "Sort$Description")
-        Assert.Equal("302,301", NodeIDs())
+        Assert.StartsWith("301,302,", NodeIDs())
+        Page.Post("__EVENTTARGET", "ctl00$ContentPlaceHolder1$GridView1", "__EVENTARGUMENT", "Page$2")
+        Assert.Equal("311", NodeIDs())
     End Sub
 
     <Fact>
