@@ -257,8 +257,7 @@ Partial Public Class NodeConfig
 
             'Get the keys
             Dim SubKey As RegistryKey
-            ' OpenSubKey returns Nothing when the key is absent; the label then keeps its markup
-            ' text.
+            ' OpenSubKey returns Nothing when the key is absent.
             SubKey = Registry.LocalMachine.OpenSubKey("Software\Cypress", False)
             If SubKey IsNot Nothing Then
                 ' A missing Version value compares equal to "" here, so the label keeps its markup

@@ -191,9 +191,9 @@ Public Class UpsTests
         Next
         Page.Open("Default_UPS.aspx")
         Page.Post("__EVENTTARGET", "ctl00$ContentPlaceHolder1$GridView1", "__EVENTARGUMENT", "Sort$Description")
-        Assert.StartsWith("311,310,", NodeIDs())
+        Assert.Equal(String.Join(",", Enumerable.Range(302, 10).Reverse()), NodeIDs())
         Page.Post("__EVENTTARGET", "ctl00$ContentPlaceHolder1$GridView1", "__EVENTARGUMENT", "Sort$Description")
-        Assert.StartsWith("301,302,", NodeIDs())
+        Assert.Equal(String.Join(",", Enumerable.Range(301, 10)), NodeIDs())
         Page.Post("__EVENTTARGET", "ctl00$ContentPlaceHolder1$GridView1", "__EVENTARGUMENT", "Page$2")
         Assert.Equal("311", NodeIDs())
     End Sub
