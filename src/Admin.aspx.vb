@@ -152,15 +152,15 @@ Public Class admin
     End Sub
 
     Protected Sub Button7_Click(ByVal sender As Object, ByVal e As EventArgs) Handles Button7.Click
-        Dim MyLogLine As String
+        Dim MyLogFile As String
         If ListBox1.SelectedItem Is Nothing Then
             Exit Sub
         End If
-        MyLogLine = ListBox1.SelectedItem.Text
+        MyLogFile = ListBox1.SelectedItem.Text
 
-        'define a new StreamReader object using the MyLogLine
+        'define a new StreamReader object using the MyLogFile
         Dim MyStreamReader As StreamReader
-        MyStreamReader = New StreamReader(MyLogLine)
+        MyStreamReader = New StreamReader(MyLogFile)
         TextBox1.Text = MyStreamReader.ReadToEnd
 
         MyStreamReader.Close()

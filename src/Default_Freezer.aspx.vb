@@ -249,10 +249,10 @@ Partial Class Default_Freezer
             Dim NodeID As Integer = CType(DataBinder.Eval(e.Row.DataItem, "NodeID"), Integer)
 
             Dim sleepingState As Boolean = False
-            Dim val As Integer = -1
+            Dim batteryStatus As Integer = -1
 
             If (DataBinder.Eval(e.Row.DataItem, "BatteryStatus").ToString <> "") Then
-                val = CType(DataBinder.Eval(e.Row.DataItem, "BatteryStatus"), Integer)
+                batteryStatus = CType(DataBinder.Eval(e.Row.DataItem, "BatteryStatus"), Integer)
             End If
 
             'Calculating the Sample Rate
@@ -311,7 +311,7 @@ Partial Class Default_Freezer
                 'Upper Control Limit 	Color.PeachPuff 	#FFDAB9 
                 e.Row.BackColor = Color.PeachPuff
                 Reading3Status = "Upper Ctl Limit"
-            ElseIf val <> -1 And val <= BatteryVoltageTripLimit Then
+            ElseIf batteryStatus <> -1 And batteryStatus <= BatteryVoltageTripLimit Then
                 Reading1Status = "Low Battery"
                 Reading2Status = "Low Battery"
                 Reading3Status = "Low Battery"
@@ -459,7 +459,7 @@ Partial Class Default_Freezer
                 If NodeID = NodeList(i).NodeID Then
                     Precision = NodeList(i).Precision
                     NodeDetail = NodeList(i).NodeDetail
-                    Return Decimal.Subtract(NodeList(i).MaxValue, NodeList(i).MinValue)
+                    Return NodeList(i).MaxValue - NodeList(i).MinValue
                 End If
             Next
         Catch ex As Exception

@@ -118,7 +118,7 @@ Partial Public Class Default_ST
             If Not e.Row.DataItem Is Nothing Then
                 NodeID = CInt(DataBinder.Eval(e.Row.DataItem, "NodeID"))
                 Dim Delta As Integer
-                Dim lowReading As Boolean = False
+                Dim nodeInactive As Boolean = False
                 Dim BattStatus As Integer = -1
                 If DataBinder.Eval(e.Row.DataItem, "BatteryStatus").ToString <> "" Then
                     BattStatus = CInt(DataBinder.Eval(e.Row.DataItem, "BatteryStatus"))
@@ -140,7 +140,7 @@ Partial Public Class Default_ST
                     ' When TimeStamp is empty, LastDataTime keeps its default minimum value and
                     ' this is True. The No Data branch below still takes precedence.
                     If LastDataTime <= currentTime Then
-                        lowReading = True
+                        nodeInactive = True
                     End If
                 End If
                 ' The verify flag is read from the node entry two IDs above the row's NodeID, the
@@ -159,7 +159,7 @@ Partial Public Class Default_ST
                     message3 = "No Data"
                     message4 = "No Data"
                     message5 = "No Data"
-                ElseIf lowReading Then
+                ElseIf nodeInactive Then
                     e.Row.BackColor = Drawing.Color.LightBlue
                     message3 = "Inactive"
                     message4 = "Inactive"
@@ -485,7 +485,7 @@ Partial Public Class Default_ST
     ''' This override is left empty so GridView1.RenderControl can render outside a server form
     ''' during export without throwing.
     ''' </summary>
-    Public Overloads Overrides Sub VerifyRenderingInServerForm(ByVal control As System.Web.UI.Control)
+    Public Overrides Sub VerifyRenderingInServerForm(ByVal control As System.Web.UI.Control)
 
     End Sub
 End Class

@@ -59,13 +59,13 @@ Partial Class Default_UPS
                 Connection.Open()
                 Dim command As New SqlCommand(sql, Connection)
                 Dim reader As SqlDataReader = command.ExecuteReader
-                Dim count As Integer = 0
+                Dim nodeID As Integer = 0
                 Dim AreAnyNodesInAlarm As Boolean ' flag to specify if any node is in Alarm
                 Dim IsNodeInAlarm As Boolean ' flag to specify if the node is in Alarm
                 Dim NodeDesc As String = ""
                 While reader.Read
 
-                    count = reader(0)
+                    nodeID = reader(0)
                     If reader(1) = "TRUE" Then
                         IsNodeInAlarm = True
                     Else

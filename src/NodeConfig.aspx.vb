@@ -848,10 +848,10 @@ Partial Public Class NodeConfig
             cn.Close()
 
             'use the exported file
-            fileName1 = New String(CType("c:\\WGRlog\\Nodeconfiguration.xls", Char()))
+            fileName1 = "c:\\WGRlog\\Nodeconfiguration.xls"
 
             'Set the file name to be downloaded
-            outputFilename = New String(CType(NodeConfigFileName, Char()))
+            outputFilename = NodeConfigFileName
 
             'download the file
             SendFile(fileName1, outputFilename)
