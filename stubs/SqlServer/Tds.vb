@@ -7,8 +7,8 @@ Imports Microsoft.Data.Sqlite
 ''' </summary>
 Class TokenWriter
     Public Shared ReadOnly Collation As Byte() = {&H9, &H4, &HD0, &H0, &H34}
-    Private Const TYPE_INT As Byte = &H26, TYPE_BIT As Byte = &H68, TYPE_FLOAT As Byte = &H6D
-    Private Const TYPE_DATETIME As Byte = &H6F, TYPE_NVARCHAR As Byte = &HE7
+    Friend Const TYPE_INT As Byte = &H26, TYPE_BIT As Byte = &H68, TYPE_FLOAT As Byte = &H6D
+    Friend Const TYPE_DATETIME As Byte = &H6F, TYPE_NVARCHAR As Byte = &HE7
     Private Const MAX_CHARS As Integer = 4000
     Private ReadOnly Buffer As New MemoryStream()
 
@@ -200,15 +200,15 @@ Class TdsReader
     Public Function Value() As Object
         Dim type As Integer = U8()
         Select Case type
-            Case &H26, &H68, &H6D, &H6F
+            Case TokenWriter.TYPE_INT, TokenWriter.TYPE_BIT, TokenWriter.TYPE_FLOAT, TokenWriter.TYPE_DATETIME
                 U8()
                 Dim length As Integer = U8()
                 If length = 0 Then Return DBNull.Value
                 Dim raw As Byte() = Take(length)
                 Select Case type
-                    Case &H68 : Return raw(0) <> 0
-                    Case &H6D : Return If(length = 4, CDbl(BitConverter.ToSingle(raw, 0)), BitConverter.ToDouble(raw, 0))
-                    Case &H6F
+                    Case TokenWriter.TYPE_BIT : Return raw(0) <> 0
+                    Case TokenWriter.TYPE_FLOAT : Return If(length = 4, CDbl(BitConverter.ToSingle(raw, 0)), BitConverter.ToDouble(raw, 0))
+                    Case TokenWriter.TYPE_DATETIME
                         If length = 4 Then Return New DateTime(1900, 1, 1).AddDays(BitConverter.ToUInt16(raw, 0)).AddMinutes(BitConverter.ToUInt16(raw, 2))
                         Return New DateTime(1900, 1, 1).AddDays(BitConverter.ToInt32(raw, 0)).AddMilliseconds(Math.Round(BitConverter.ToUInt32(raw, 4) / 0.3))
                     Case Else
@@ -228,7 +228,7 @@ Class TdsReader
                 Dim magnitude(15) As Byte
                 Array.Copy(Take(length - 1), magnitude, length - 1)
                 Return New Decimal(BitConverter.ToInt32(magnitude, 0), BitConverter.ToInt32(magnitude, 4), BitConverter.ToInt32(magnitude, 8), Not positive, CByte(scale))
-            Case &HE7, &HA7, &HEF, &HAF
+            Case TokenWriter.TYPE_NVARCHAR, &HA7, &HEF, &HAF
                 Dim maxLength As Integer = U16()
                 Take(5)
                 Dim raw As Byte()
@@ -250,7 +250,7 @@ Class TdsReader
                     If length = &HFFFF Then Return DBNull.Value
                     raw = Take(length)
                 End If
-                Return If(type = &HE7 OrElse type = &HEF, Encoding.Unicode.GetString(raw), Encoding.Latin1.GetString(raw))
+                Return If(type = TokenWriter.TYPE_NVARCHAR OrElse type = &HEF, Encoding.Unicode.GetString(raw), Encoding.Latin1.GetString(raw))
             Case &H63, &H23
                 Position += 4
                 Take(5)
